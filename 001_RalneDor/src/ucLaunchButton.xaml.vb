@@ -200,7 +200,7 @@ Public Class ucLaunchButton
         Try
             Dim lnch As New clsLaunch(Me)
             'if this is the registry editor we can run
-            If Me.SpecialItem = clsSpecialCommands.SpecialItems.No_Special_Command AndAlso Me.FileName.ToLower.EndsWith("regedit.exe") AndAlso Me.CommandLineArguments IsNot Nothing AndAlso Me.CommandLineArguments.Trim.ToUpper.StartsWith("HKEY_") Then
+            If Me.SpecialItem = clsSpecialCommands.SpecialItems.Undefined AndAlso Me.FileName.ToLower.EndsWith("regedit.exe") AndAlso Me.CommandLineArguments IsNot Nothing AndAlso Me.CommandLineArguments.Trim.ToUpper.StartsWith("HKEY_") Then
                 lnch.RunRegedit()
             Else
                 lnch.Run()

@@ -100,18 +100,18 @@ Public Class winShowMessage
     Private Function GetMessageBoxImage(ByVal icon As MessageBoxImage) As ImageSource
         Select Case icon
             Case MessageBoxImage.Asterisk
-                Return IconToImageSource(Drawing.SystemIcons.Information)
+                Return IconToImageSource(System.Drawing.SystemIcons.Information)
             Case MessageBoxImage.Exclamation
-                Return IconToImageSource(Drawing.SystemIcons.Warning)
+                Return IconToImageSource(System.Drawing.SystemIcons.Warning)
             Case MessageBoxImage.Hand
-                Return IconToImageSource(Drawing.SystemIcons.Error)
+                Return IconToImageSource(System.Drawing.SystemIcons.Error)
             Case MessageBoxImage.Question
-                Return IconToImageSource(Drawing.SystemIcons.Question)
+                Return IconToImageSource(System.Drawing.SystemIcons.Question)
             Case Else
                 Return Nothing
         End Select
     End Function
-    Private Function IconToImageSource(ByVal icon As Drawing.Icon) As ImageSource
+    Private Function IconToImageSource(ByVal icon As System.Drawing.Icon) As ImageSource
         ' Int32Rect.Empty takes the whole icon.
         Return Interop.Imaging.CreateBitmapSourceFromHIcon(icon.Handle, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
     End Function

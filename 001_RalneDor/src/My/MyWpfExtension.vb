@@ -74,7 +74,6 @@ Namespace My
         ''' this application. For elements in this collection, the objects
         ''' identity should not be assumed to stay constant.
         ''' </summary>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         <Global.System.Runtime.CompilerServices.CompilerGenerated()> _
         <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         Friend NotInheritable Class [MyWindows]
@@ -84,7 +83,6 @@ Namespace My
             ''' Create__Instance__. A constructor that reads its own My.Windows property then fails
             ''' with a clear message instead of recursing without end.
             ''' </summary>
-            <Global.System.Diagnostics.DebuggerHidden()> _
             <Global.System.ThreadStatic()> _
             Private Shared s_WindowBeingCreated As Global.System.Collections.Hashtable
 
