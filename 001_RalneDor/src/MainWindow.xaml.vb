@@ -78,8 +78,9 @@ Class MainWindow
                 ' ShowError.
                 Dim tf As ucButtonFrame = CType(CType(tcMain.Items(tcMain.SelectedIndex), TabItem).Content, ucButtonFrame)
                 tf.SetLaunchButtonHandlers(nb)
-                Dim wp As WrapPanel = CType(tf.Content, WrapPanel)
+                Dim wp As WrapPanel = tf.wrpButtons
                 wp.Children.Add(nb)
+                clsCommon.IsDirty = True
             End If
         Catch ex As Exception
             ShowError(ex)
@@ -116,13 +117,14 @@ Class MainWindow
         Try
             If clsCommon.CopiedButton IsNot Nothing Then
                 Dim bf As ucButtonFrame = CType(CType(tcMain.Items(tcMain.SelectedIndex), TabItem).Content, ucButtonFrame)
-                Dim wp As WrapPanel = CType(bf.Content, WrapPanel)
+                Dim wp As WrapPanel = bf.wrpButtons
                 Dim btn As ucLaunchButton = clsCommon.CopiedButton
                 ' The pasted button takes this frame's handlers. CopiedButton is cleared so the
                 ' same instance is never added to a second panel.
                 bf.SetLaunchButtonHandlers(btn)
                 wp.Children.Add(btn)
                 clsCommon.CopiedButton = Nothing
+                clsCommon.IsDirty = True
             End If
         Catch ex As Exception
             ShowError(ex)
@@ -229,7 +231,7 @@ Class MainWindow
             ' match instead of repeating it.
             For tabNum As Integer = fStruct.TabNum To tcMain.Items.Count - 1
                 Dim bf As ucButtonFrame = CType(CType(tcMain.Items(tabNum), TabItem).Content, ucButtonFrame)
-                Dim wp As WrapPanel = CType(bf.Content, WrapPanel)
+                Dim wp As WrapPanel = bf.wrpButtons
                 For btnNum As Integer = fStruct.ButtonNum To wp.Children.Count - 1
                     Dim btn As ucLaunchButton = wp.Children(btnNum)
                     If btn.Description.ToLower.Contains(Text.ToLower) Then
@@ -331,6 +333,7 @@ Class MainWindow
                                "and all its contents?", "RalneDor",
                                MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
                 tcMain.Items.RemoveAt(e)
+                RenumberTabs()
                 clsCommon.IsDirty = True
             End If
         Catch ex As Exception
@@ -345,8 +348,7 @@ Class MainWindow
                 Dim newIndex As Integer = e - 1
                 tcMain.Items.RemoveAt(e)
                 tcMain.Items.Insert(newIndex, tab)
-                Dim th As ucGroupTabHeader = CType(tab.Header, ucGroupTabHeader)
-                th.TabNum = newIndex
+                RenumberTabs()
                 tcMain.SelectedIndex = newIndex
                 clsCommon.IsDirty = True
             End If
@@ -362,14 +364,23 @@ Class MainWindow
                 Dim newIndex As Integer = e + 1
                 tcMain.Items.RemoveAt(e)
                 tcMain.Items.Insert(newIndex, tab)
-                Dim th As ucGroupTabHeader = CType(tab.Header, ucGroupTabHeader)
-                th.TabNum = newIndex
+                RenumberTabs()
                 tcMain.SelectedIndex = newIndex
                 clsCommon.IsDirty = True
             End If
         Catch ex As Exception
             ShowError(ex)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Each header raises its menu events with its TabNum, so every TabNum must equal its tab's
+    ''' index.
+    ''' </summary>
+    Private Sub RenumberTabs()
+        For i As Integer = 0 To tcMain.Items.Count - 1
+            CType(CType(tcMain.Items(i), TabItem).Header, ucGroupTabHeader).TabNum = i
+        Next
     End Sub
 
     Private Sub Tab_RenameTab(Sender As Object, NewName As String)
@@ -459,8 +470,9 @@ Class MainWindow
             If Dirty Then
                 txtTitle.Text = "RalneDor 2 *"
                 If clsSettings.AutoSave Then
-                    ' Stop then Start restarts the interval, so autosave fires five minutes after
-                    ' the latest change, not the first.
+                    ' Stop then Start restarts the interval, so autosave fires the set number of
+                    ' minutes after the latest change, not the first.
+                    AutoSaveTimer.Interval = TimeSpan.FromMinutes(clsSettings.AutoSaveInterval)
                     AutoSaveTimer.Stop()
                     AutoSaveTimer.Start()
                 End If
@@ -541,8 +553,8 @@ Class MainWindow
                 Environment.Exit(0)
             End If
 
-            ' Five minutes. The tick saves only when AutoSave is on and there are unsaved changes.
-            AutoSaveTimer.Interval = New TimeSpan(0, 0, 5, 0)
+            ' IsDirtyChanged sets the interval from the settings. The tick saves only when AutoSave is
+            ' on and there are unsaved changes.
             AddHandler AutoSaveTimer.Tick, AddressOf AutoSaveTimer_Tick
             AddHandler clsCommon.IsDirtyChanged, AddressOf IsDirtyChanged
             m_NotifyIcon.Visible = True

@@ -23,8 +23,10 @@ Public Class ucLaunchButton
             TimerHits = 0
             FoundTimer.Start()
             ' This reads whatever ToolTip object is on the button right now. ToolTipOpening
-            ' replaces that object each time it opens, so the flash colours the latest one.
-            foundTooltip = CType(btnLaunch.ToolTip, ToolTip)
+            ' replaces that object each time it opens, so the flash colours the latest one. A
+            ' button not yet hovered may hold a String or Nothing, and then gets a new ToolTip.
+            foundTooltip = TryCast(btnLaunch.ToolTip, ToolTip)
+            If foundTooltip Is Nothing Then foundTooltip = New ToolTip With {.Content = Me.Description}
             With foundTooltip
                 .PlacementTarget = btnLaunch
                 .Placement = PlacementMode.Left
