@@ -12,7 +12,6 @@ Namespace TsudaKageyu
         Private Const RT_GROUP_ICON As Integer = 14
 
         Private m_Data As Byte()
-        Private m_ResourceRva As Integer
         Private m_ResourceOffset As Integer
         Private m_Sections As New List(Of Integer())
         Private m_IconFiles As New List(Of Byte())
@@ -36,9 +35,9 @@ Namespace TsudaKageyu
                 m_Sections.Add({ReadInt32(s + 12), ReadInt32(s + 8), ReadInt32(s + 16), ReadInt32(s + 20)})
             Next
             ' The resource table is data directory 2; an image without one holds no icons.
-            m_ResourceRva = ReadInt32(directories + 2 * 8)
-            If m_ResourceRva = 0 Then Exit Sub
-            m_ResourceOffset = RvaToOffset(m_ResourceRva)
+            Dim resourceRva As Integer = ReadInt32(directories + 2 * 8)
+            If resourceRva = 0 Then Exit Sub
+            m_ResourceOffset = RvaToOffset(resourceRva)
 
             Dim icons As New Dictionary(Of Integer, Byte())
             Dim groups As New List(Of Byte())
