@@ -1,7 +1,7 @@
 Imports System.Windows
 
 ''' <summary>
-''' Empty body; the Info property is added by the partial class.
+''' Empty body; the Info property is on RalneDor's Application class.
 ''' </summary>
 Class Application
     Inherits System.Windows.Application
