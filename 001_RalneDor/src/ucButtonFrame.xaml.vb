@@ -277,7 +277,6 @@ Public Class ucButtonFrame
                         If Not HandleDroppedFile(FileList(0)) Then
                             Dim win As New winNoLink
                             win.ShowDialog()
-                            Return
                         End If
                     End If
                 Else
@@ -289,6 +288,7 @@ Public Class ucButtonFrame
                 If Uri.IsWellFormedUriString(url, UriKind.Absolute) Then
                     HandleDroppedUrl(url)
                 End If
+                e.Handled = True
             ElseIf TypeOf Sender Is ucLaunchButton Then
                 ' This format comes from MouseDrag, which passes the button object itself as the
                 ' drag data.
