@@ -305,6 +305,7 @@ Public Class ucButtonFrame
                 ' added again.
                 wrpButtons.Children.Remove(DroppedItem)
                 wrpButtons.Children.Add(DroppedItem)
+                clsCommon.IsDirty = True
             End If
         Catch ex As Exception
             clsError.ShowError(ex)
