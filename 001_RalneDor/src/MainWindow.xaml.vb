@@ -386,7 +386,7 @@ Class MainWindow
     Private Sub Tab_RenameTab(Sender As Object, NewName As String)
         Try
             clsCommon.IsDirty = True
-            CType(tcMain.SelectedContent, ucButtonFrame).TabRenamed(NewName)
+            CType(CType(tcMain.Items(CType(Sender, ucGroupTabHeader).TabNum), TabItem).Content, ucButtonFrame).TabRenamed(NewName)
         Catch ex As Exception
             ShowError(ex)
         End Try
