@@ -68,12 +68,12 @@ Public Class UpdateTests
 
     <Fact>
     Public Sub AssemblyOverloadTakesNameAndThreeVersionParts()
-        Dim v As Version = GetType(clsUpdate).Assembly.GetName().Version
-        Dim current As String = $"{v.Major}.{v.Minor}.{v.Build}"
-        Dim newer As String = $"{v.Major}.{v.Minor}.{v.Build + 1}"
-        m_Lines = "RalneDor " & newer & vbLf
-        Assert.Equal(newer, clsUpdate.CheckUpdate(GetType(clsUpdate).Assembly))
-        m_Lines = "RalneDor " & current & vbLf
-        Assert.Equal(String.Empty, clsUpdate.CheckUpdate(GetType(clsUpdate).Assembly))
+        ' RalneDor's own version is 1.0.0.0, where the third and fourth parts can't be told apart.
+        Dim name As New Reflection.AssemblyName("RalneDor") With {.Version = New Version(1, 2, 3, 4)}
+        Dim versioned As Reflection.Assembly = AppDomain.CurrentDomain.DefineDynamicAssembly(name, Reflection.Emit.AssemblyBuilderAccess.Run)
+        m_Lines = "RalneDor 1.2.4" & vbLf
+        Assert.Equal("1.2.4", clsUpdate.CheckUpdate(versioned))
+        m_Lines = "RalneDor 1.2.3" & vbLf
+        Assert.Equal(String.Empty, clsUpdate.CheckUpdate(versioned))
     End Sub
 End Class
