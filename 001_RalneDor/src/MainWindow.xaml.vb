@@ -491,8 +491,9 @@ Class MainWindow
 
     Private Sub LoadXml(FilePath As String)
         Try
-            ' Tabs are cleared before the file is read. A file that fails to load leaves no tabs,
-            ' and IsDirty stays as it was.
+            ' Tabs are cleared before the file is read. A file that fails to load leaves no tabs or
+            ' only some, and IsDirty is cleared so that close or autosave does not write them over
+            ' the saved data.
             tcMain.Items.Clear()
             Dim xDoc As New XmlDocument
             xDoc.Load(FilePath)
@@ -509,6 +510,7 @@ Class MainWindow
             ' cleared.
             clsCommon.IsDirty = False
         Catch ex As Exception
+            clsCommon.IsDirty = False
             ShowError(ex)
         End Try
     End Sub
