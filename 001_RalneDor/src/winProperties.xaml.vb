@@ -81,20 +81,25 @@ Public Class winProperties
     Private Sub btnOK_Click(sender As Object, e As RoutedEventArgs) Handles btnOK.Click
         Try
             With button
-                .FileName = ffFileName.SelectedFile
-                .CommandLineArguments = txtArguments.Text
-                .StartupFolder = pfStartup.SelectedPath
-                .PreventDoubleRun = chkDoubleRun.IsChecked
-                .RunAsAdministrator = chkAdmin.IsChecked
+                ' A special item's hidden panel was never loaded, so its values are not written.
+                If Not IsSpecialItem Then
+                    .FileName = ffFileName.SelectedFile
+                    .CommandLineArguments = txtArguments.Text
+                    .StartupFolder = pfStartup.SelectedPath
+                    .PreventDoubleRun = chkDoubleRun.IsChecked
+                    .RunAsAdministrator = chkAdmin.IsChecked
+                End If
                 .Description = txtDescription.Text
                 .btnLaunch.ToolTip = .Description
-                .UseProgram = ffUseProgram.SelectedFile
-                If rboMinmized.IsChecked Then
-                    .WinStyle = ProcessWindowStyle.Minimized
-                ElseIf rboMaximized.IsChecked Then
-                    .WinStyle = ProcessWindowStyle.Maximized
-                Else
-                    .WinStyle = ProcessWindowStyle.Normal
+                If Not IsSpecialItem Then
+                    .UseProgram = ffUseProgram.SelectedFile
+                    If rboMinmized.IsChecked Then
+                        .WinStyle = ProcessWindowStyle.Minimized
+                    ElseIf rboMaximized.IsChecked Then
+                        .WinStyle = ProcessWindowStyle.Maximized
+                    Else
+                        .WinStyle = ProcessWindowStyle.Normal
+                    End If
                 End If
             End With
         Catch ex As Exception
