@@ -237,9 +237,11 @@ Public Class ucButtonFrame
 
     Private Sub MoveItem(FromItem As ucLaunchButton, ToItem As ucLaunchButton)
         Try
+            ' A button dropped on itself stays where it is.
+            If FromItem Is ToItem Then Return
             ' Removing first makes the position of ToItem count without FromItem, so FromItem
             ' lands just after ToItem. If ToItem is not found, newPos is 0 and FromItem goes to
-            ' the front. This includes dropping a button on itself.
+            ' the front.
             wrpButtons.Children.Remove(FromItem)
             Dim newPos As Integer = FindPosition(ToItem) + 1
             If newPos < wrpButtons.Children.Count Then
