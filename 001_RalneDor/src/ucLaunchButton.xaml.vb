@@ -132,7 +132,9 @@ Public Class ucLaunchButton
             If ai.path <> String.Empty Then
                 'we have an alternate icon
                 If Not File.Exists(ai.path) Then
-                    Exit Sub
+                    ' A moved or deleted icon file falls back to the program's icon below. AltIcon
+                    ' keeps the stored path, because ai is a copy.
+                    ai.path = String.Empty
                 End If
             End If
             'we have a program to back-up, or it is actually an icon file
