@@ -88,7 +88,7 @@ Namespace My
 
             ''' <summary>
             ''' Returns an existing window unchanged. Only a Nothing field causes a new window to be
-            ''' built. The type is added to the table before New T() runs, which is what the check
+            ''' built. The type is in the table only while New T() runs, which is what the check
             ''' above relies on.
             ''' </summary>
             <Global.System.Diagnostics.DebuggerHidden()> _
@@ -102,7 +102,11 @@ Namespace My
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable()
                     End If
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
