@@ -176,6 +176,7 @@ Class MainWindow
                     ' missing name.
                     If key.GetValueNames().Contains(sKeyName) Then key.DeleteValue(sKeyName)
                 End If
+                key.Close()
             End If
         Catch ex As Exception
             ShowError(ex)
@@ -454,6 +455,7 @@ Class MainWindow
                 Me.Top = key.GetValue("Top", 100)
                 Me.Left = key.GetValue("Left", 100)
                 Me.Width = key.GetValue("Width", 0)
+                key.Close()
             End If
             ' Resizing with the grip sets SizeToContent back to Manual, so the SizeChanged handler
             ' sets Height again. The height keeps fitting the content while the user controls the
@@ -614,6 +616,7 @@ Class MainWindow
                 key.SetValue("Top", Me.Top, Microsoft.Win32.RegistryValueKind.DWord)
                 key.SetValue("Left", Me.Left, Microsoft.Win32.RegistryValueKind.DWord)
                 key.SetValue("Width", Me.Width, Microsoft.Win32.RegistryValueKind.DWord)
+                key.Close()
             End If
         Catch ex As Exception
             ShowError(ex)

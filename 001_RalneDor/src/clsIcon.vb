@@ -66,6 +66,7 @@ Public Class clsIcon
                     ' If the key is absent, Nme stays the address, matches neither a file nor a
                     ' folder, and ends with the placeholder icon.
                     Nme = CStr(cmdKey.GetValue("")).Split(""""c)(1)
+                    cmdKey.Close()
                 End If
             End If
             ' An empty name leaves the current image unchanged.

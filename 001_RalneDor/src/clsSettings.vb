@@ -52,6 +52,7 @@ Public Class clsSettings
                     AltIcon.iconNumber = CInt(theKey.GetValue(cAltIconNo, 0))
                     ButtonSize = CInt(theKey.GetValue(cButtonSize, 33))
                     FontSize = CInt(theKey.GetValue(cFontSize, 12))
+                    theKey.Close()
                 End If
             Else
                 ' Nothing has been loaded, so the fields still hold their defaults and these
@@ -76,6 +77,7 @@ Public Class clsSettings
             theKey.SetValue(cAltIconNo, AltIcon.iconNumber, RegistryValueKind.DWord)
             theKey.SetValue(cButtonSize, ButtonSize, RegistryValueKind.DWord)
             theKey.SetValue(cFontSize, FontSize, RegistryValueKind.DWord)
+            theKey.Close()
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
