@@ -95,7 +95,7 @@ Class MainWindow
             Dim dlg As New Microsoft.Win32.SaveFileDialog
             ' The default name carries the date and time, and the user can still change it in the
             ' dialog.
-            Dim FName As String = "Backup_" & Now.ToString("yyyyMMdd_hhmm")
+            Dim FName As String = "Backup_" & Now.ToString("yyyyMMdd_HHmm")
             With dlg
                 .DefaultExt = "xml"
                 .FileName = FName
