@@ -69,17 +69,19 @@ Public Class clsUpdate
                 Return False
             End Try
 
-            Dim sr As New IO.StreamReader(s)
+            ' Closing the reader also closes the response stream, even when the read throws.
+            Using sr As New IO.StreamReader(s)
 
-            While sr.Peek >= 0
-                ' Only whitespace-separated "name version" lines count; a duplicate name throws,
-                ' stopping the read.
-                Dim line As String() = sr.ReadLine.Split
-                If line.Count = 2 Then
-                    dict.Add(line(0), line(1))
-                    ReturnValue = True
-                End If
-            End While
+                While sr.Peek >= 0
+                    ' Only whitespace-separated "name version" lines count; a duplicate name
+                    ' throws, stopping the read.
+                    Dim line As String() = sr.ReadLine.Split
+                    If line.Count = 2 Then
+                        dict.Add(line(0), line(1))
+                        ReturnValue = True
+                    End If
+                End While
+            End Using
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
