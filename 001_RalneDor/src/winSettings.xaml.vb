@@ -45,9 +45,10 @@ Public Class winSettings
             clsSettings.FontSize = CInt(sldFontSize.Value)
         Catch ex As Exception
             clsError.ShowError(ex)
+            Exit Sub
         End Try
-        ' Runs even if saving threw. Settings assigned before the failing line keep their new
-        ' values.
+        ' Reached only when every setting was read. After a failure the dialog stays open, and
+        ' settings assigned before the failing line keep their new values.
         Me.DialogResult = True
     End Sub
     Private Sub chkAutoSave_Checked(Sender As Object) Handles chkAutoSave.Checked
