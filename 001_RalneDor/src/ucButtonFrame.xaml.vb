@@ -171,7 +171,7 @@ Public Class ucButtonFrame
             Dim lb As New ucLaunchButton
 
             If DroppedUrl.ToLower.EndsWith(".url") Then
-                GetDataFromShortcut(DroppedUrl, lb)
+                If Not GetDataFromShortcut(DroppedUrl, lb) Then Exit Sub
                 ' For a .url file the button opens the address read from it, not the .url file.
                 FileName = lb.FileName
             Else
