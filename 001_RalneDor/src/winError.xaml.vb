@@ -57,9 +57,10 @@ Public Class winError
             Dim theSubject As String = String.Format("Error in {0}", txtProgram.Text)
 
             ' %0D%0A is the percent-encoded CR LF that a mailto body needs for its line breaks.
+            ' FilterErrorText splits on CR, so the error's lines are separated by bare LFs.
             Dim body As String = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}",
                                                txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text,
-                                               txtError.Text.Replace(vbCrLf, "%0D%0A"))
+                                               txtError.Text.Replace(vbLf, "%0D%0A"))
             Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", theAdress, theSubject, body))
         Catch ex As Exception
             MessageBox.Show("Unable to create email")
