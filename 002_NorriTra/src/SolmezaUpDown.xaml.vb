@@ -68,9 +68,10 @@ Public Class SolmezaUpDown
 
     Private Sub txtUpDown_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtUpDown.TextChanged
         ' Text that is empty, non-numeric or out of range restores the last accepted value. For
-        ' example, with Maximum 999 and value 100, typing a fourth digit brings back "100".
+        ' example, with Maximum 999 and value 100, typing a fourth digit brings back "100". The
+        ' number is rounded as a Double, so one too large for an Integer is out of range too.
         If IsNumeric(txtUpDown.Text) Then
-            Dim iVal As Integer = CInt(txtUpDown.Text)
+            Dim iVal As Double = Math.Round(CDbl(txtUpDown.Text))
             If iVal >= m_Minimum AndAlso iVal <= m_Maximum Then
                 Value = iVal
             Else
