@@ -1,6 +1,5 @@
 Imports System.Windows
 Imports System.Windows.Navigation
-Imports IWshRuntimeLibrary
 Imports File = System.IO.File
 Imports System.Reflection
 

@@ -1,5 +1,4 @@
 Imports NorriTra
-Imports IconExtractor
 
 ''' <summary>
 ''' Interaction logic for winProperties.xaml
