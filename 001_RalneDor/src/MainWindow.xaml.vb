@@ -503,8 +503,8 @@ Class MainWindow
             ' carry a Name attribute.
             Dim xList As XmlNodeList = xDoc.SelectNodes("RalneDor/Tab")
             For Each xTabNode As XmlNode In xList
-                Dim clsName As String = xTabNode.Attributes.Item("Name").Value
-                Dim Num As Integer = AddNewTab(clsName)
+                Dim TabName As String = xTabNode.Attributes.Item("Name").Value
+                Dim Num As Integer = AddNewTab(TabName)
                 Dim bf As ucButtonFrame = CType(CType(tcMain.Items(Num), TabItem).Content, ucButtonFrame)
                 bf.LoadXML(xTabNode)
             Next
