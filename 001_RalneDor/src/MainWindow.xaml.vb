@@ -99,7 +99,7 @@ Class MainWindow
             With dlg
                 .DefaultExt = "xml"
                 .FileName = FName
-                .InitialDirectory = $"{BackupPath}"
+                .InitialDirectory = BackupPath
                 .Filter = "xml files|*.xml"
                 .FilterIndex = 0
                 If .ShowDialog Then SaveXml(.FileName)
@@ -136,7 +136,7 @@ Class MainWindow
             If MessageBox.Show($"This will overwrite your current configuration!{vbCrLf}Are you sure that's what you want?", "RalneDor", MessageBoxButton.YesNo, MessageBoxImage.Exclamation) = MessageBoxResult.No Then Exit Sub
             Dim dlg As New Microsoft.Win32.OpenFileDialog
             With dlg
-                .InitialDirectory = $"{BackupPath}"
+                .InitialDirectory = BackupPath
                 .Filter = "xml files|*.xml"
                 .FilterIndex = 0
                 If .ShowDialog Then LoadXml(.FileName)
