@@ -354,7 +354,7 @@ Public Class ucButtonFrame
             Dim lb As ucLaunchButton = DirectCast(sender, ucLaunchButton)
             If lb IsNot Nothing Then
                 ' DoDragDrop blocks until the drop finishes.
-                Dim thing As DragDropEffects = System.Windows.DragDrop.DoDragDrop(lb, lb, DragDropEffects.All)
+                System.Windows.DragDrop.DoDragDrop(lb, lb, DragDropEffects.All)
             End If
         Catch ex As Exception
             clsError.ShowError(ex)

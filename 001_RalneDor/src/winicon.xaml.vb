@@ -118,10 +118,8 @@ Public Class winIcon
 
             Dim ucDisplay As ucIconDisplay
             ucDisplay = sender
-            Dim LocalIconNo As Integer
 
-            LocalIconNo = ucDisplay.Tag
-            Me.SelectedIconNo = LocalIconNo
+            Me.SelectedIconNo = ucDisplay.Tag
 
 
             ' Only one icon shows as selected. This assumes wrpIcons holds only ucIconDisplay

@@ -36,7 +36,6 @@ Public Class winMoveToTab
 
         For n As Integer = 0 To m_TabList.Count - 1
 
-            Dim TabName As String = m_TabList.Item(n)
             Dim TabItm As New ListBoxItem
             TabItm.Content = m_TabList(n)
 
