@@ -64,7 +64,7 @@ Public Class winShowMessage
         Dim Source As Controls.Button = CType(sender, Controls.Button)
         ' Each Tag holds a MessageBoxResult from EnableButtons. If the window is closed without a
         ' button, Result keeps its default of 0, MessageBoxResult.None.
-        Result = CType(CInt(Source.Tag), MessageBoxResult)
+        Result = CType(Source.Tag, MessageBoxResult)
         ' Closes the window and makes ShowDialog return True, which is what callers check before
         ' reading Result.
         Me.DialogResult = True
