@@ -51,7 +51,7 @@ Public Class clsIcon
         Dim img As Icon
 
         Try
-            If LaunchButton.SpecialItem > 0 Then
+            If LaunchButton.SpecialItem > clsSpecialCommands.SpecialItems.Undefined Then
                 SetSpecialImage(LaunchButton)
                 Exit Sub
             End If

@@ -38,7 +38,7 @@ Public Class clsLaunch
         Dim PName As String
 
         Try
-            If Button.SpecialItem > 0 Then
+            If Button.SpecialItem > clsSpecialCommands.SpecialItems.Undefined Then
                 clsSpecialCommands.ExecuteSpecialCommand(Button.SpecialItem)
             Else
                 'Get possible "program" to run program with

@@ -54,7 +54,7 @@ Public Class ucLaunchButton
     Private Sub cmnuProperties_Click(sender As Object, e As RoutedEventArgs) Handles cmnuProperties.Click
         Try
             ' The second argument is True only for special commands.
-            Dim wp As New winProperties(Me, (Me.SpecialItem > 0))
+            Dim wp As New winProperties(Me, (Me.SpecialItem > clsSpecialCommands.SpecialItems.Undefined))
             If wp.ShowDialog Then
                 clsCommon.IsDirty = True
                 ' The icon is rebuilt after the dialog, using the same order as LoadXML.
@@ -115,7 +115,7 @@ Public Class ucLaunchButton
             End If
             ' No file name and no special command marks a UWP entry. The tooltip then shows grey
             ' and skips the running check.
-            If Me.FileName = String.Empty AndAlso Me.SpecialItem = 0 Then
+            If Me.FileName = String.Empty AndAlso Me.SpecialItem = clsSpecialCommands.SpecialItems.Undefined Then
                 Me.IsUWP = True
             End If
             'and finally we have the all important icon
